@@ -1,0 +1,142 @@
+Module H_读写频
+    ''' <summary>
+    ''' True reads and False writes. Tries the port in COMStatus first, then every listed port
+    ''' except COM1.
+    ''' </summary>
+    Public Sub Read_Comport(ByVal RorW As Boolean) '1读2写
+        Dim runFlag1, runFlag2 As Boolean
+        runFlag1 = True
+        runFlag2 = False
+        If Not A.COMStatus.Text = Nothing Then
+            A.SerialPort1.PortName = A.COMStatus.Text
+            If Not COMopen(True) Then
+                ' If a port cannot be opened, the port dialog is shown and the whole operation
+                ' ends, both here and inside the search.
+                AFcom.ShowDialog()       '不能通过预设串口打开串口，那么就按照老办法搜索串口
+                AFRW.Button1.Enabled = True
+                AFRW.Button1.Focus()
+                Exit Sub
+            Else
+                TnowRW = My.Computer.Clock.TickCount
+                If Connect1() Then GoTo SSSB
+            End If
+        End If
+        Get_PortName()
+
+        Dim T0 As Integer = 0
+        ' The loop runs over a copy of the list. T0 tracks the matching ListBox1 index and also
+        ' advances for COM1.
+        Dim tmp(AFcom.ListBox1.Items.Count - 1) As String
+        For K As Integer = 0 To AFcom.ListBox1.Items.Count - 1
+            tmp(K) = AFcom.ListBox1.Items(K)
+        Next
+
+        For Each n In tmp
+
+            If A.SerialPort1.IsOpen Then A.SerialPort1.Close()
+
+            If Not n = "COM1" Then
+                AFcom.ListBox1.SelectedIndex = T0
+                A.COMStatus.Text = n
+                A.SerialPort1.PortName = n
+                ' Keeps only the part after "COM", e.g. "COM12" stores "12".
+                If n.Length > 3 Then SaveCompotr = Mid(n, 4, n.Length - 3)
+                UART_Init()
+                A.SerialPort1.Open()
+                If Not COMopen(True) Then
+
+                    AFcom.ShowDialog()       '不能通过预设串口打开串口，那么就按照老办法搜索串口
+                    AFRW.Button1.Enabled = True
+                    AFRW.Button1.Focus()
+                    Exit Sub
+                Else
+                    TnowRW = My.Computer.Clock.TickCount
+                    If Connect1() Then GoTo SSSB
+
+                End If
+
+            End If
+
+            T0 = T0 + 1  '自增
+        Next n
+        ' No port answered the handshake. runFlag2 is still False, so ERR_RW reports a handshake
+        ' failure.
+        If Not Runcode Then GoTo ERR_RW
+SSSB:
+        runFlag2 = SendStart1()     '握手成功就发送0x53
+        If Not runFlag2 Then GoTo ERR_RW
+        ' Case runFlag1 matches True, so a correct password continues to the transfer.
+        Select Case PassWordFlag
+            Case False
+                MsgBox(LangStr(1422), MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.YesNo)
+                AFRW.Close()
+                A.SerialPort1.Close()
+                AFRW.Button1.Enabled = True    '打开写频读频就诶按钮
+                AFRW.Button1.Focus()
+                Exit Sub
+            Case runFlag1
+        End Select
+        Try
+            Select Case RorW
+                Case False
+                    If WriteData(5, 130) Then
+                        FormMsgBox(ProgName, 2, LangStr(1420), 300, 160) '"写频成功，请重新上电使用！"
+                        If MIMACLEAR Then
+                            A.TextBox1.Text = ""
+                            A.TextBox2.Text = ""
+                        End If
+
+                    Else
+                        FormMsgBox(ProgName, 2, LangStr(1421), 300, 160) ' "写频失败！")
+                    End If
+                    AFRW.Close()
+                Case runFlag1
+                    If ReadFQData(5, 130) Then
+                        ' Rows 39 to 120 keep their current ReadData. Rows 5–38 and 121–130 are
+                        ' replaced from CopyReadData before ReadToLoad reads them.
+                        For K As Integer = 5 To 130
+                            If K > 38 And K < 121 Then
+
+                            Else
+                                For kk As Integer = 0 To 11
+                                    ReadData(K, kk) = CopyReadData(K, kk)
+                                Next
+                            End If
+
+                        Next
+                        FormMsgBox(ProgName, 2, LangStr(1418), 300, 160) '"读频成功！")
+                        ReadToLoad()
+                        AFRW.Close()
+                    Else
+                        FormMsgBox(ProgName, 2, LangStr(1419), 300, 160) '"读频失败！")
+
+                        AFRW.Close()
+                    End If
+            End Select
+            AFRW.Button1.Enabled = True    '打开写频读频就诶按钮
+            AFRW.Button1.Focus()
+            A.SerialPort1.Close()
+
+            Select Case MsgKey
+                Case 1, 8 : AFRW.Close()
+                Case 2 : AFRW.PG.Value = 0
+            End Select
+        Catch ex As Exception
+            FormMsgBox(ProgName, 2, LangStr(1421), 300, 160) '"写频失败！")
+            GoTo ERR_RW
+        End Try
+        Exit Sub
+ERR_RW:
+        ' Only the handshake-failure path is handled here.
+        If Not runFlag2 Then
+            FormMsgBox(ProgName, 2, LangStr(1417), 300, 160) '握手失败
+            AFRW.Button1.Enabled = True
+            AFRW.Button1.Focus()
+            A.SerialPort1.Close()
+            Exit Sub
+        End If
+
+    End Sub
+
+
+End Module
