@@ -15,7 +15,7 @@ Module G_ReadToLoad
         Long1 = A.DGV.Columns.Count
         Forminit = True  '开始初始化各项参数
         With A
-
+            .ComboBox14.Items.Clear()
             For K As Integer = 0 To .DGV.Rows.Count - 1
                 REG1 = 2 * K + 7  '将信道顺序转换为通道在Read里的编号
                 REG2 = REG1 + 1    '写频率时，一个信道的两个8位寄存器
