@@ -44,8 +44,10 @@ Module Tests
                               End Sub)
             Else ' a message box: note its texts and press its OK
                 Boxes.Add(F.GetType().Name & ":" & String.Join("|", F.Controls.Cast(Of Control).Select(Function(C) C.Text)))
-                F.BeginInvoke(Sub() If F.AcceptButton Is Nothing Then F.Close() Else F.AcceptButton.PerformClick())
-                F.BeginInvoke(Sub() Seen.Remove(F))
+                F.BeginInvoke(Sub()
+                                  If F.AcceptButton Is Nothing Then F.Close() Else F.AcceptButton.PerformClick()
+                                  Seen.Remove(F)
+                              End Sub)
             End If
         Next
     End Sub
@@ -191,8 +193,8 @@ Module Tests
         RunRW(W.A.ReadMenu, "12")
         SwitchLanguage(True)
         RunRW(W.A.WriteMenu, "12")
+        Expect("written as read", Shown(1420))
         SwitchLanguage(False)
-        Expect("written as read", Shown(1420) Or Boxes.Any(Function(B) B.Contains(LS(1420, 1))))
         Expect("bytes as read", SameRows(TestImage(), IO.File.ReadAllBytes(Img)))
     End Sub
     Sub WrongPasswordWrite()
