@@ -172,12 +172,12 @@ Module G_ReadToLoad
 
 
             Dim UU As Byte = ReadData(125, 10) '标题
-            ' A title byte above 15 is stored as 255 and the first entry is chosen. Otherwise the
-            ' byte is 0-based, so 4 selects item "5". If no item matches, the selection is left
-            ' unchanged.
+            ' A title byte above 15 is stored as 255 and the first entry, if any, is chosen.
+            ' Otherwise the byte is 0-based, so 4 selects item "5". If no item matches, the
+            ' selection is left unchanged.
             If UU > 15 Then
                 ReadData(125, 10) = 255
-                .ComboBox14.SelectedIndex = 0
+                .ComboBox14.SelectedIndex = If(.ComboBox14.Items.Count > 0, 0, -1)
             Else
 
 

@@ -42,7 +42,6 @@ Module H_读写频
                 ' Keeps only the part after "COM", e.g. "COM12" stores "12".
                 If n.Length > 3 Then SaveCompotr = Mid(n, 4, n.Length - 3)
                 UART_Init()
-                A.SerialPort1.Open()
                 If Not COMopen(True) Then
 
                     AFcom.ShowDialog()       '不能通过预设串口打开串口，那么就按照老办法搜索串口
@@ -68,7 +67,7 @@ SSSB:
         ' Case runFlag1 matches True, so a correct password continues to the transfer.
         Select Case PassWordFlag
             Case False
-                MsgBox(LangStr(1422), MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.YesNo)
+                MsgBox(LangStr(1422), MsgBoxStyle.OkOnly)
                 AFRW.Close()
                 A.SerialPort1.Close()
                 AFRW.Button1.Enabled = True    '打开写频读频就诶按钮
@@ -122,19 +121,18 @@ SSSB:
                 Case 2 : AFRW.PG.Value = 0
             End Select
         Catch ex As Exception
-            FormMsgBox(ProgName, 2, LangStr(1421), 300, 160) '"写频失败！")
+            FormMsgBox(ProgName, 2, LangStr(If(RorW, 1419, 1421)), 300, 160) '"读频失败！" or "写频失败！"
             GoTo ERR_RW
         End Try
         Exit Sub
 ERR_RW:
-        ' Only the handshake-failure path is handled here.
-        If Not runFlag2 Then
-            FormMsgBox(ProgName, 2, LangStr(1417), 300, 160) '握手失败
-            AFRW.Button1.Enabled = True
-            AFRW.Button1.Focus()
-            A.SerialPort1.Close()
-            Exit Sub
-        End If
+        ' A failed handshake is reported here; after a failed transfer the Catch has reported it.
+        ' Either way the port is let go and the button enabled again.
+        If Not runFlag2 Then FormMsgBox(ProgName, 2, LangStr(1417), 300, 160) '握手失败
+        AFRW.Button1.Enabled = True
+        AFRW.Button1.Focus()
+        A.SerialPort1.Close()
+        Exit Sub
 
     End Sub
 

@@ -39,7 +39,12 @@ Module Tests
             If F.GetType().Assembly Is GetType(A).Assembly Then
                 Dim Act As Action(Of Form) = If(Answers.Count > 0, Answers.Dequeue(), Sub(D) D.Close())
                 F.BeginInvoke(Sub()
-                                  Act(F)
+                                  Try
+                                      Act(F)
+                                  Catch ex As Exception
+                                      Faults.Add(ex.Message)
+                                      F.Close()
+                                  End Try
                                   Seen.Remove(F)
                               End Sub)
             Else ' a message box: note its texts and press its OK
@@ -69,7 +74,10 @@ Module Tests
         W.A.COMStatus.Text = Port
     End Sub
     Sub StopRadio()
-        For Each P In Procs : P.Kill() : P.WaitForExit() : Next
+        For Each P In Procs
+            If Not P.HasExited Then P.Kill()
+            P.WaitForExit()
+        Next
         Procs.Clear()
         IO.File.Delete(Port)
         IO.File.Delete(Far)
@@ -140,6 +148,15 @@ Module Tests
         W.A.COMStatus.Text = Port
         RunRW(W.A.ReadMenu, "")
         Expect("handshake failure shown", Shown(1417) And Not Shown(1418))
+        ' A listed port that is no serial port: the search shows the port dialog.
+        Dim Asked As Boolean, Ask As EventHandler = Sub() Asked = Asked Or W.AFcom.Visible
+        AddHandler W.AFcom.VisibleChanged, Ask
+        IO.File.WriteAllText("/dev/ttyUSB8", "")
+        W.A.COMStatus.Text = ""
+        RunRW(W.A.ReadMenu, "")
+        IO.File.Delete("/dev/ttyUSB8")
+        RemoveHandler W.AFcom.VisibleChanged, Ask
+        Expect("port dialog for a port that won't open", Asked And W.AFRW.Button1.Enabled)
     End Sub
     Sub WrongPasswordRead()
         StartRadio(TestImage(), "12")
@@ -165,6 +182,21 @@ Module Tests
                 .ComboBox2.SelectedIndex = 3 And .ComboBox3.SelectedIndex = 10 And .ComboBox4.SelectedIndex = 5 And .ComboBox5.SelectedIndex = 4)
             Expect("title channels once", .ComboBox14.Items.Count = 3 And .ComboBox14.Text = "3")
         End With
+        ' The radio lost halfway through a read: the port is let go and Read can be pressed again.
+        Dim Dialog As AFRW = W.AFRW, Link As Process = Procs(0)
+        Dialog.PG.Value = 0
+        Dim Unplug As New Threading.Thread(Sub()
+                                                Do Until Dialog.PG.Value > 5 : Threading.Thread.Sleep(10) : Loop
+                                                Link.Kill()
+                                            End Sub)
+        Unplug.Start()
+        RunRW(W.A.ReadMenu, "12")
+        Expect("port let go after a lost radio", Not W.A.SerialPort1.IsOpen And Dialog.Button1.Enabled)
+        ' An erased radio: no channel and a title byte of &HFF.
+        StopRadio()
+        StartRadio(New Byte() {})
+        RunRW(W.A.ReadMenu, "")
+        Expect("erased radio loaded", Not Forminit And W.A.ComboBox14.Items.Count = 0 And W.A.DGV(1, 0).Value Is Nothing)
     End Sub
     Sub Write()
         Dim M() As Byte = TestImage()
