@@ -12,7 +12,6 @@ Module G_LangChanged
     ''' loaded.
     ''' </summary>
     Sub LangChanged()
-        Dim tmp0 As String
         With AFcom
             .Text = LangStr(1211)
             .LBcomlist.Text = LangStr(1216)
@@ -97,7 +96,6 @@ Module G_LangChanged
                 ' in language 0 or 1 are swapped. Numeric tones, D codes and read-only cells keep
                 ' their current text.
                 If .DGV(2, K).ReadOnly = False Then
-                    tmp0 = .DGV(2, K).Value
                     Select Case .DGV(2, K).Value
                         Case LS(1414, 0), LS(1414, 1) '关闭
 

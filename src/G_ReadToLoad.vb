@@ -5,23 +5,18 @@ Module G_ReadToLoad
     ''' K=0 uses rows 7 and 8 and K=3 uses rows 13 and 14.
     ''' </summary>
     Public Sub ReadToLoad()
-        Dim REG1, REG2, REGB, REGB2 As Integer
+        Dim REG1, REG2 As Integer
         Dim WR1, WR2 As String
         Dim DATATEMP As Byte
 
         Dim tmp1 As Single
-        Dim Long1 As Integer
 
-        Long1 = A.DGV.Columns.Count
         Forminit = True  '开始初始化各项参数
         With A
             .ComboBox14.Items.Clear()
             For K As Integer = 0 To .DGV.Rows.Count - 1
                 REG1 = 2 * K + 7  '将信道顺序转换为通道在Read里的编号
                 REG2 = REG1 + 1    '写频率时，一个信道的两个8位寄存器
-
-                REGB = 2 * (K + 1) + 5
-                REGB2 = REGB + 1
 
                 ' Bytes 4..7 of row REG1 hold the receive value and bytes 8..11 the transmit
                 ' value, joined highest byte first.

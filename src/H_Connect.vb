@@ -16,8 +16,6 @@ Module H_Connect
 
         Next Z
 
-        If Not Runcode Then
-        End If
         Return Runcode
     End Function
 

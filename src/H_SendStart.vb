@@ -31,8 +31,7 @@ Module H_SendStart
                 tmp = Replace(tmp & MCodeREAD(SC.RR(K)), " ", "")
             Next
             passwork = tmp
-            Dim Select1 As String = A.TextBox1.Text
-            Select Case Select1
+            Select Case A.TextBox1.Text
                 Case SuperKey
                     PassWordFlag = True
                 Case tmp

@@ -4,8 +4,7 @@ Module H_读写频
     ''' except COM1.
     ''' </summary>
     Public Sub Read_Comport(ByVal RorW As Boolean) '1读2写
-        Dim runFlag1, runFlag2 As Boolean
-        runFlag1 = True
+        Dim runFlag2 As Boolean
         runFlag2 = False
         If Not A.COMStatus.Text = Nothing Then
             A.SerialPort1.PortName = A.COMStatus.Text
@@ -64,17 +63,14 @@ Module H_读写频
 SSSB:
         runFlag2 = SendStart1()     '握手成功就发送0x53
         If Not runFlag2 Then GoTo ERR_RW
-        ' Case runFlag1 matches True, so a correct password continues to the transfer.
-        Select Case PassWordFlag
-            Case False
-                MsgBox(LangStr(1422), MsgBoxStyle.OkOnly)
-                AFRW.Close()
-                A.SerialPort1.Close()
-                AFRW.Button1.Enabled = True    '打开写频读频就诶按钮
-                AFRW.Button1.Focus()
-                Exit Sub
-            Case runFlag1
-        End Select
+        If Not PassWordFlag Then
+            MsgBox(LangStr(1422), MsgBoxStyle.OkOnly)
+            AFRW.Close()
+            A.SerialPort1.Close()
+            AFRW.Button1.Enabled = True    '打开写频读频就诶按钮
+            AFRW.Button1.Focus()
+            Exit Sub
+        End If
         Try
             Select Case RorW
                 Case False
@@ -89,7 +85,7 @@ SSSB:
                         FormMsgBox(ProgName, 2, LangStr(1421), 300, 160) ' "写频失败！")
                     End If
                     AFRW.Close()
-                Case runFlag1
+                Case True
                     If ReadFQData(5, 130) Then
                         ' Rows 39 to 120 keep their current ReadData. Rows 5–38 and 121–130 are
                         ' replaced from CopyReadData before ReadToLoad reads them.
