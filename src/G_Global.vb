@@ -1,7 +1,7 @@
 Module G_Global
     Public ReadData(130, 11), CopyReadData(130, 11), WriteBuf(130, 11) As Byte
     Public Runcode, PassWordFlag, Forminit As Boolean, MIMACLEAR As Boolean = True
-    Public passwork, SaveCompotr As String, ProgName As String = "Analog1"
+    Public PassWord, SaveComport As String, ProgName As String = "Analog1"
     Public TnowRW, MsgKey As Integer, RWLatency As Integer = 20, RWCycles As Integer = 50
     ' Nothing can be typed into a text box to match it, so the radio's own password stays the
     ' only way in.

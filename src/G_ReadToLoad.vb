@@ -9,7 +9,7 @@ Module G_ReadToLoad
         Dim WR1, WR2 As String
         Dim DATATEMP As Byte
 
-        Dim tmp1 As Single
+        Dim RxMHz As Single
 
         Forminit = True  '开始初始化各项参数
         With A
@@ -39,9 +39,9 @@ Module G_ReadToLoad
 
                         '判断表格里的频率值在本按钮索引所在的参数范围内
 
-                        tmp1 = Val(WR1) / 100000
+                        RxMHz = Val(WR1) / 100000
 
-                        If RXFQMin <= tmp1 And tmp1 <= RXFQMax Then
+                        If RXFQMin <= RxMHz And RxMHz <= RXFQMax Then
                         Else
                             ' Steps through ComboBox1 until the value lies within
                             ' RXFQMin..RXFQMax. If no index fits, the last one stays selected. The
@@ -49,7 +49,7 @@ Module G_ReadToLoad
                             For J As Integer = 0 To Com1Max - 1
                                 .CB1index = J
                                 .ComboBox1.SelectedIndex = J
-                                If RXFQMin <= tmp1 And tmp1 <= RXFQMax Then
+                                If RXFQMin <= RxMHz And RxMHz <= RXFQMax Then
 
                                     Exit For
                                 End If
@@ -166,11 +166,11 @@ Module G_ReadToLoad
             End Try
 
 
-            Dim UU As Byte = ReadData(125, 10) '标题
+            Dim TitleByte As Byte = ReadData(125, 10) '标题
             ' A title byte above 15 is stored as 255 and the first entry, if any, is chosen.
             ' Otherwise the byte is 0-based, so 4 selects item "5". If no item matches, the
             ' selection is left unchanged.
-            If UU > 15 Then
+            If TitleByte > 15 Then
                 ReadData(125, 10) = 255
                 .ComboBox14.SelectedIndex = If(.ComboBox14.Items.Count > 0, 0, -1)
             Else

@@ -4,7 +4,7 @@ Module H_SendStart
     ''' here, so the caller gets whatever value it holds at that point.
     ''' </summary>
     Public Function SendStart1() As Boolean
-        Dim tmp As String
+        Dim Digits As String
         Try
 
 
@@ -24,17 +24,17 @@ Module H_SendStart
             End If
 
 
-            tmp = ""
+            Digits = ""
             ' The TX5 reply is decoded with spaces removed and compared with TextBox1. A match
             ' with SuperKey or with this value sets PassWordFlag.
             For K As Integer = 0 To UBound(SC.RR)
-                tmp = Replace(tmp & MCodeREAD(SC.RR(K)), " ", "")
+                Digits = Replace(Digits & MCodeREAD(SC.RR(K)), " ", "")
             Next
-            passwork = tmp
+            PassWord = Digits
             Select Case A.TextBox1.Text
                 Case SuperKey
                     PassWordFlag = True
-                Case tmp
+                Case Digits
                     PassWordFlag = True
                 Case Else
                     PassWordFlag = False

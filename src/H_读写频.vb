@@ -4,8 +4,8 @@ Module H_读写频
     ''' except COM1.
     ''' </summary>
     Public Sub Read_Comport(ByVal RorW As Boolean) '1读2写
-        Dim runFlag2 As Boolean
-        runFlag2 = False
+        Dim Started As Boolean
+        Started = False
         If Not A.COMStatus.Text = Nothing Then
             A.SerialPort1.PortName = A.COMStatus.Text
             If Not COMopen(True) Then
@@ -17,29 +17,29 @@ Module H_读写频
                 Exit Sub
             Else
                 TnowRW = My.Computer.Clock.TickCount
-                If Connect1() Then GoTo SSSB
+                If Connect1() Then GoTo Handshaken
             End If
         End If
         Get_PortName()
 
-        Dim T0 As Integer = 0
-        ' The loop runs over a copy of the list. T0 tracks the matching ListBox1 index and also
-        ' advances for COM1.
-        Dim tmp(AFcom.ListBox1.Items.Count - 1) As String
+        Dim PortIndex As Integer = 0
+        ' The loop runs over a copy of the list. PortIndex tracks the matching ListBox1 index and
+        ' also advances for COM1.
+        Dim PortNames(AFcom.ListBox1.Items.Count - 1) As String
         For K As Integer = 0 To AFcom.ListBox1.Items.Count - 1
-            tmp(K) = AFcom.ListBox1.Items(K)
+            PortNames(K) = AFcom.ListBox1.Items(K)
         Next
 
-        For Each n In tmp
+        For Each n In PortNames
 
             If A.SerialPort1.IsOpen Then A.SerialPort1.Close()
 
             If Not n = "COM1" Then
-                AFcom.ListBox1.SelectedIndex = T0
+                AFcom.ListBox1.SelectedIndex = PortIndex
                 A.COMStatus.Text = n
                 A.SerialPort1.PortName = n
                 ' Keeps only the part after "COM", e.g. "COM12" stores "12".
-                If n.Length > 3 Then SaveCompotr = Mid(n, 4, n.Length - 3)
+                If n.Length > 3 Then SaveComport = Mid(n, 4, n.Length - 3)
                 UART_Init()
                 If Not COMopen(True) Then
 
@@ -49,20 +49,20 @@ Module H_读写频
                     Exit Sub
                 Else
                     TnowRW = My.Computer.Clock.TickCount
-                    If Connect1() Then GoTo SSSB
+                    If Connect1() Then GoTo Handshaken
 
                 End If
 
             End If
 
-            T0 = T0 + 1  '自增
+            PortIndex = PortIndex + 1  '自增
         Next n
-        ' No port answered the handshake. runFlag2 is still False, so ERR_RW reports a handshake
+        ' No port answered the handshake. Started is still False, so ERR_RW reports a handshake
         ' failure.
         If Not Runcode Then GoTo ERR_RW
-SSSB:
-        runFlag2 = SendStart1()     '握手成功就发送0x53
-        If Not runFlag2 Then GoTo ERR_RW
+Handshaken:
+        Started = SendStart1()     '握手成功就发送0x53
+        If Not Started Then GoTo ERR_RW
         If Not PassWordFlag Then
             MsgBox(LangStr(1422), MsgBoxStyle.OkOnly)
             AFRW.Close()
@@ -124,7 +124,7 @@ SSSB:
 ERR_RW:
         ' A failed handshake is reported here; after a failed transfer the Catch has reported it.
         ' Either way the port is let go and the button enabled again.
-        If Not runFlag2 Then FormMsgBox(ProgName, 2, LangStr(1417), 300, 160) '握手失败
+        If Not Started Then FormMsgBox(ProgName, 2, LangStr(1417), 300, 160) '握手失败
         AFRW.Button1.Enabled = True
         AFRW.Button1.Focus()
         A.SerialPort1.Close()

@@ -162,7 +162,7 @@ Module Tests
         StartRadio(TestImage(), "12")
         RunRW(W.A.ReadMenu, "123")
         Expect("a box, no read", Boxes.Count = 1 And Not Shown(1418) And W.A.DGV(1, 0).Value Is Nothing)
-        Expect("radio's password decoded", passwork = "12")
+        Expect("radio's password decoded", PassWord = "12")
     End Sub
     Sub Read()
         StartRadio(TestImage(), "12")
