@@ -10,7 +10,7 @@ Module G_Global
     Public RXFQMin, RXFQMax As Single
     Public LS(1500, 1) As String, LSid As Integer, LangFlag As Boolean = True
     Public CTCIndex(258) As String
-    ' Step 1 of the protocol: the request that puts the radio into program mode (WriteBuf row 1).
+    ' The request that puts the radio into program mode (WriteBuf row 1).
     Private ReadOnly ProgMode As Byte() = {&H41, &H4E, &H41, &H4C, &H4F, &H47, &H31, &H0}
 
     Public ReadOnly Property Com1Max As Integer

@@ -82,7 +82,7 @@ Module Tests
         IO.File.Delete(Port)
         IO.File.Delete(Far)
     End Sub
-    ' Job 4 or 5: the menu opens AFRW and its Button1 starts; AFRW is closed if left open.
+    ' Read or write: the menu opens AFRW and its Button1 starts; AFRW is closed if left open.
     Sub RunRW(ByVal Menu As ToolStripMenuItem, ByVal Password As String)
         W.A.TextBox1.Text = Password
         Answers.Enqueue(Sub(F)
